@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="CentralLinePatientList.aspx.vb" Inherits="NS_CentralLinePatientList" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="CentralLinePatientList.aspx.vb" Inherits="NS_CentralLinePatientList" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
 
@@ -12,6 +12,9 @@
     <link href="../css/EMRPatientRecord.css" rel="stylesheet" type="text/css" />
     <link href="../css/NSStyle.css" rel="stylesheet" type="text/css" />
     <script src="../Scripts/jquery-1.9.1.js" type="text/javascript"></script>
+    <script src="../Scripts/php-date-formatter.min.js" type="text/javascript"></script>
+    <script src="../Scripts/jquery.datetimepicker.min.js" type="text/javascript"></script>
+    <script src="../Scripts/CentralLinePatientList.js" type="text/javascript"></script>
     <link href="../CSS/jquery.datetimepicker.css" rel="stylesheet" type="text/css" />
     <script type="text/javascript">
 
@@ -68,6 +71,8 @@
                                                 </div>
                                             </div>
                                         </div>
+                                    </div>
+                                    <table><tbody>
                                 </HeaderTemplate>
                                 <ItemTemplate>
                                     <tr class="TableData">

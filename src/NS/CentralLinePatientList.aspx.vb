@@ -121,7 +121,7 @@ Public Class NS_CentralLinePatientList
                 End If
 
                 rw("RemovalDate") = CType(ctrlFoot.FindControl("txtRemovalDate"), HtmlControls.HtmlInputText).Value
-                If _genFun.ConvertToDate(CType(ctrlFoot.FindControl("hidFootInsertDate"), HtmlControls.HtmlInputHidden).Value, dte, "dd/MM/yyyy hh:mm:ss tt") Then
+                If _genFun.ConvertToDate(CType(ctrlFoot.FindControl("txtInsertDate"), HtmlControls.HtmlInputText).Value, dte, "dd/MM/yyyy hh:mm:ss tt") Then
                     rw("InsertDate") = dte
                 End If
 
@@ -238,6 +238,10 @@ Public Class NS_CentralLinePatientList
     Protected Sub btnSave_Click(sender As Object, e As EventArgs) Handles btnSave.Click
         SaveDetails()
 
+    End Sub
+
+    Protected Sub btnClose_Click(sender As Object, e As EventArgs) Handles btnClose.Click
+        _genFun.RunScript(Me, "window.close();", False)
     End Sub
 
     Private Sub LoadCentralLinePatientDetails()
