@@ -127,7 +127,7 @@ Public Class NS_CentralLinePatientList
 
                 rw("Cancelled") = "0"
 
-                If tb.Select("Slno='" & CType(ctrlFoot.FindControl("hidFootItemSlno"), HtmlControls.HtmlInputHidden).Value & "'").Count = 0 Then
+                If tb.Select("ItemSlno='" & CType(ctrlFoot.FindControl("hidFootItemSlno"), HtmlControls.HtmlInputHidden).Value & "'").Count = 0 Then
                     tb.Rows.Add(rw)
                 End If
                 ctrlFoot = Nothing
@@ -231,6 +231,7 @@ Public Class NS_CentralLinePatientList
 
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.RunScript(Me, "ShowError('Error','Error while saving data');", False)
         End Try
 
     End Sub
