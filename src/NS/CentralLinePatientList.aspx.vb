@@ -174,16 +174,16 @@ Public Class NS_CentralLinePatientList
     End Sub
 
     Private Sub SaveDetails()
-        Dim cylazaUserBLL As Cylaza.Sysatro.CAS.Domain.CentralLinePatientsBLL
-        Dim cylazaUserDTO As Cylaza.Sysatro.CAS.Core.CentralLinePatientsDto
+        Dim centralLineBLL As Cylaza.Sysatro.CAS.Domain.CentralLinePatientsBLL
+        Dim patientDTO As Cylaza.Sysatro.CAS.Core.CentralLinePatientsDto
 
         Dim entry As Cylaza.Sysatro.CAS.Core.CentralLinePatientsDto
         Dim isValidated As Boolean
         Dim insDate As DateTime
         Dim remDate As DateTime
 
-        cylazaUserDTO = New Cylaza.Sysatro.CAS.Core.CentralLinePatientsDto()
-        cylazaUserBLL = New Cylaza.Sysatro.CAS.Domain.CentralLinePatientsBLL()
+        patientDTO = New Cylaza.Sysatro.CAS.Core.CentralLinePatientsDto()
+        centralLineBLL = New Cylaza.Sysatro.CAS.Domain.CentralLinePatientsBLL()
 
         Try
             If RptrCentLineEntry.Items.Count = 0 Then
@@ -192,12 +192,12 @@ Public Class NS_CentralLinePatientList
                 Exit Sub
             End If
 
-            cylazaUserDTO.PtNo = Request("Pt_No").ToString
-            cylazaUserDTO.IpNo = Request("IpNo").ToString
-            cylazaUserDTO.MhCode = Session("HoCode")
-            cylazaUserDTO.UsCode = Session("UserCode")
-            cylazaUserDTO.DoCode = Request("DoCode")
-            cylazaUserDTO.CallFrom = Request("Form")
+            patientDTO.PtNo = Request("Pt_No").ToString
+            patientDTO.IpNo = Request("IpNo").ToString
+            patientDTO.MhCode = Session("HoCode")
+            patientDTO.UsCode = Session("UserCode")
+            patientDTO.DoCode = Request("DoCode")
+            patientDTO.CallFrom = Request("Form")
 
             Dim lstEntries As List(Of CentralLinePatientsDto) = New List(Of CentralLinePatientsDto)
 
@@ -219,7 +219,7 @@ Public Class NS_CentralLinePatientList
             Next
             rpt = Nothing
 
-            isValidated = cylazaUserBLL.SaveCentralLinePatientDetails(cylazaUserDTO, lstEntries)
+            isValidated = centralLineBLL.SaveCentralLinePatientDetails(patientDTO, lstEntries)
 
             If isValidated = True Then
                 _genFun.RunScript(Me, "ShowError('Info','Data Saved');", False)
@@ -246,10 +246,10 @@ Public Class NS_CentralLinePatientList
     End Sub
 
     Private Sub LoadCentralLinePatientDetails()
-        Dim cylazaUserBLL As New Cylaza.Sysatro.CAS.Domain.CentralLinePatientsBLL
+        Dim centralLineBLL As New Cylaza.Sysatro.CAS.Domain.CentralLinePatientsBLL
         Dim dt As New DataTable
         Try
-            dt = cylazaUserBLL.LoadCentralLinePatientDetails(Request("Pt_No"), Request("IpNo"), Request("Form"))
+            dt = centralLineBLL.LoadCentralLinePatientDetails(Request("Pt_No"), Request("IpNo"), Request("Form"))
             RptrCentLineEntry.DataSource = dt
             RptrCentLineEntry.DataBind()
             RunScript("scrolltbl();", True)
