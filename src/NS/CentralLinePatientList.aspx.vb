@@ -80,8 +80,6 @@ Public Class NS_CentralLinePatientList
 
                 'Store values
 
-                Dim rpt As Repeater = RptrCentLineEntry
-
 
                 tb.Clear()
                 For i = 0 To RptrCentLineEntry.Items.Count - 1
@@ -89,17 +87,16 @@ Public Class NS_CentralLinePatientList
                     itemCount = itemCount + 1
                     rw("Slno") = itemCount
 
-                    rw("ItemSlno") = CType(rpt.Items(i).FindControl("hdnItemId"), HtmlControls.HtmlInputHidden).Value
+                    rw("ItemSlno") = CType(RptrCentLineEntry.Items(i).FindControl("hdnItemId"), HtmlControls.HtmlInputHidden).Value
 
-                    rw("RemovalDate") = CType(rpt.Items(i).FindControl("hdnRemovalDate"), HtmlControls.HtmlInputHidden).Value
-                    If _genFun.ConvertToDate(CType(rpt.Items(i).FindControl("hdnInsertDate"), HtmlControls.HtmlInputHidden).Value, dte, "dd/MM/yyyy hh:mm:ss tt") Then
+                    rw("RemovalDate") = CType(RptrCentLineEntry.Items(i).FindControl("hdnRemovalDate"), HtmlControls.HtmlInputHidden).Value
+                    If _genFun.ConvertToDate(CType(RptrCentLineEntry.Items(i).FindControl("hdnInsertDate"), HtmlControls.HtmlInputHidden).Value, dte, "dd/MM/yyyy hh:mm:ss tt") Then
                         rw("InsertDate") = dte
                     End If
-                    rw("Cancelled") = CType(rpt.Items(i).FindControl("hdnCancelled"), HtmlControls.HtmlInputHidden).Value
+                    rw("Cancelled") = CType(RptrCentLineEntry.Items(i).FindControl("hdnCancelled"), HtmlControls.HtmlInputHidden).Value
                     preItemCount = rw("ItemSlno")
                     tb.Rows.Add(rw)
                 Next
-                rpt = Nothing
 
                 'Add New Value
 
@@ -142,14 +139,11 @@ Public Class NS_CentralLinePatientList
                 hdnMode.Value = "E"
 
 
-                Dim rpt As Repeater = RptrCentLineEntry
-
-
                 tb.Clear()
                 For i = 0 To RptrCentLineEntry.Items.Count - 1
 
 
-                    If e.CommandArgument = CType(rpt.Items(i).FindControl("hdnItemId"), HtmlControls.HtmlInputHidden).Value Then
+                    If e.CommandArgument = CType(RptrCentLineEntry.Items(i).FindControl("hdnItemId"), HtmlControls.HtmlInputHidden).Value Then
 
 
                         'Get Footer Control 
@@ -166,7 +160,6 @@ Public Class NS_CentralLinePatientList
 
 
                 Next
-                rpt = Nothing
 
         End Select
 
@@ -201,23 +194,20 @@ Public Class NS_CentralLinePatientList
 
             Dim lstEntries As List(Of CentralLinePatientsDto) = New List(Of CentralLinePatientsDto)
 
-            Dim rpt As Repeater = RptrCentLineEntry
-
             For i = 0 To RptrCentLineEntry.Items.Count - 1
                 entry = New CentralLinePatientsDto
 
-                entry.SerialNo = CType(rpt.Items(i).FindControl("hdnItemId"), HtmlControls.HtmlInputHidden).Value
-                If _genFun.ConvertToDate(CType(rpt.Items(i).FindControl("hdnInsertDate"), HtmlControls.HtmlInputHidden).Value, insDate, "dd/MM/yyyy hh:mm:ss tt") Then
+                entry.SerialNo = CType(RptrCentLineEntry.Items(i).FindControl("hdnItemId"), HtmlControls.HtmlInputHidden).Value
+                If _genFun.ConvertToDate(CType(RptrCentLineEntry.Items(i).FindControl("hdnInsertDate"), HtmlControls.HtmlInputHidden).Value, insDate, "dd/MM/yyyy hh:mm:ss tt") Then
                     entry.InsertDate = insDate
                 End If
-                If _genFun.ConvertToDate(CType(rpt.Items(i).FindControl("hdnRemovalDate"), HtmlControls.HtmlInputHidden).Value, remDate, "dd/MM/yyyy hh:mm:ss tt") Then
+                If _genFun.ConvertToDate(CType(RptrCentLineEntry.Items(i).FindControl("hdnRemovalDate"), HtmlControls.HtmlInputHidden).Value, remDate, "dd/MM/yyyy hh:mm:ss tt") Then
                     entry.RemoveDate = remDate
                 Else
                     entry.RemoveDate = DateTime.MinValue
                 End If
                 lstEntries.Add(entry)
             Next
-            rpt = Nothing
 
             isValidated = centralLineBLL.SaveCentralLinePatientDetails(patientDTO, lstEntries)
 
