@@ -10,6 +10,9 @@ if ! command -v mono >/dev/null || ! command -v fastcgi-mono-server4 >/dev/null 
     DEBIAN_FRONTEND=noninteractive apt-get install -y --no-install-recommends mono-complete mono-fastcgi-server4 nginx-light
 fi
 
+# A server killed with an earlier session can leave its socket lock naming a PID that is no live postgres; it blocks the start.
+lock=/var/run/postgresql/.s.PGSQL.5432.lock
+[ -f "$lock" ] && ! grep -qa postgres "/proc/$(head -1 "$lock")/cmdline" 2>/dev/null && rm -f "$lock"
 pg_ctlcluster 15 main start 2>/dev/null || pg_ctlcluster 15 main status >/dev/null
 runuser -u postgres -- psql -tAc "SELECT 1 FROM pg_roles WHERE rolname = 'cas'" | grep -q 1 ||
     runuser -u postgres -- psql -c "CREATE ROLE cas LOGIN PASSWORD 'cas'"
